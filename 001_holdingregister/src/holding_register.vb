@@ -6,8 +6,9 @@ Module holding_register
     Dim tcpClient As TcpClient
     Dim master As ModbusIpMaster
 
-    Sub main()
+    Sub main(args As String())
         Dim ipAddress As String = "192.168.100.210"
+        If args.Length > 0 Then ipAddress = args(0)
         Dim port As Integer = 502
 
         tcpClient = New TcpClient(ipAddress, port)

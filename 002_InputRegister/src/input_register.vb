@@ -4,8 +4,9 @@ Imports Modbus.Device
 Module input_register
     Dim tcpClient As TcpClient
     Dim master As ModbusIpMaster
-    Sub main()
+    Sub main(args As String())
         Dim host As String = "192.168.100.210"
+        If args.Length > 0 Then host = args(0)
         Dim port As Integer = 502
         Dim slaveId As Byte = 1
         Dim startAddress As UShort = 480
