@@ -1,22 +1,6 @@
-Public Class InputRegisterTests
+Public Class WindowTests
     <Fact>
-    Sub ConsolePrintsTheFiveFloatsFrom480()
-        Using standIn As New DeviceStandIn("--tcp 502 --input 480:" & Device.Registers(3.25F, -7.5F, 42.0F, 0.125F, 123.456F))
-            Dim output As String = Device.Run("InputRegisterConsole.exe")
-            Assert.Contains(Device.Lines("AI", 3.25F, -7.5F, 42.0F, 0.125F, 123.456F) & "Press enter to exit....", output)
-        End Using
-    End Sub
-
-    <Fact>
-    Sub ConsolePrintsTheDevicesRefusalAndEnds()
-        Using standIn As New DeviceStandIn("--tcp 502 --input 0:1,2")
-            Dim output As String = Device.Run("InputRegisterConsole.exe")
-            Assert.Contains("function code 4, exception code 2." & Environment.NewLine & "Press enter to exit....", output)
-        End Using
-    End Sub
-
-    <Fact>
-    Sub WindowPollsTheChannelsIntoTheGridUntilDisconnect()
+    Sub PollsTheChannelsIntoTheGridUntilDisconnect()
         Using standIn As New DeviceStandIn("--tcp 1502 --input 0:7,300,65535,12"), form As New Form1()
             form.Show()
             form.Controls("txtIP").Text = "127.0.0.1"
