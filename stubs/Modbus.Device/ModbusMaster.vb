@@ -53,7 +53,7 @@ Namespace Modbus.Device
 
         Public Sub WriteSingleRegister(slaveAddress As Byte, registerAddress As UShort, value As UShort)
             Dim answer As Byte() = Request(6, slaveAddress, registerAddress, value)
-            If answer.Length <> 5 OrElse (CInt(answer(1)) << 8 Or answer(2)) <> registerAddress OrElse (CInt(answer(3)) << 8 Or answer(4)) <> value Then
+            If answer.Length <> 5 OrElse Word(answer, 1) <> registerAddress OrElse Word(answer, 3) <> value Then
                 Throw New IOException("The device's answer does not echo the register written.")
             End If
         End Sub
@@ -65,7 +65,7 @@ Namespace Modbus.Device
             End If
             Dim registers(numberOfPoints - 1) As UShort
             For i As Integer = 0 To numberOfPoints - 1
-                registers(i) = CUShort(CInt(answer(2 + 2 * i)) << 8 Or answer(3 + 2 * i))
+                registers(i) = CUShort(Word(answer, 2 + 2 * i))
             Next
             Return registers
         End Function
@@ -77,6 +77,11 @@ Namespace Modbus.Device
             End If
             If answer(0) <> functionCode Then Throw New IOException(String.Format("The device answered function code {0} to function code {1}.", answer(0), functionCode))
             Return answer
+        End Function
+
+        ''' <summary>The big-endian 16-bit word at the index, as Modbus sends addresses, counts and registers.</summary>
+        Protected Shared Function Word(bytes As Byte(), index As Integer) As Integer
+            Return CInt(bytes(index)) << 8 Or bytes(index + 1)
         End Function
     End Class
 
@@ -106,7 +111,7 @@ Namespace Modbus.Device
             Transport.Stream.Write(frame, 0, frame.Length)
 
             Dim header As Byte() = Transport.Read(7)
-            Dim length As Integer = CInt(header(4)) << 8 Or header(5)
+            Dim length As Integer = Word(header, 4)
             If header(0) <> frame(0) OrElse header(1) <> frame(1) OrElse header(2) <> 0 OrElse header(3) <> 0 OrElse header(6) <> slaveAddress OrElse length < 2 Then
                 Throw New IOException("The MBAP header of the answer does not match the request.")
             End If
