@@ -65,6 +65,7 @@ namespace holding_register
             {
                 Console.WriteLine(ex.Message);
             }
+            serialPort.Close();
 
             Console.WriteLine("Press enter to exit....");
             Console.ReadLine();

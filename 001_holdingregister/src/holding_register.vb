@@ -70,6 +70,7 @@ Module holding_register
         Catch e As Exception
             Console.WriteLine(e.Message)
         End Try
+        tcpClient.Close()
 
         Console.WriteLine("Press enter to exit....")
         Console.ReadLine()

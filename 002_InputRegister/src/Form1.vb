@@ -50,7 +50,7 @@ Public Class Form1
 
     Private Sub btConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btConnect.Click
 
-        Dim port As Integer = Convert.ToInt16(txtPort.Text)
+        Dim port As Integer = Convert.ToInt32(txtPort.Text)
         Dim ipAddress As String = txtIP.Text
 
         masterTcpClient = New TcpClient(ipAddress, port)

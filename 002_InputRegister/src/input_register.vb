@@ -30,6 +30,7 @@ Module input_register
         Catch ex As Exception
             Console.WriteLine(ex.Message)
         End Try
+        tcpClient.Close()
 
         Console.WriteLine("Press enter to exit....")
         Console.ReadLine()
