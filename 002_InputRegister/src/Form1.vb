@@ -29,8 +29,8 @@ Public Class Form1
 
     Private Sub timerScan_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerScan.Tick
         Try
-            Dim slaveId As Byte = CByte(1)
-            Dim startAddress As UInt16 = CUShort(0)
+            Dim slaveId As Byte = 1
+            Dim startAddress As UInt16 = 0
             Dim numberOfPoints As UInt16 = UInt16.Parse(txtChannelNumber.Text)
             Dim mastResult As UShort()
 
